@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="ResultEntryFormatedForm.aspx.vb" Inherits="LR_ResultEntryFormatedForm" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="ResultEntryFormatedForm.aspx.vb" Inherits="LR_ResultEntryFormatedForm" %>
 
 <%@ Register Assembly="CKEditor.NET" Namespace="CKEditor.NET" TagPrefix="CKEditor" %>
 <!DOCTYPE html>
