@@ -229,6 +229,7 @@ Partial Class LR_ResultEntryFormatedForm
           chkAbnormal.Checked = False
 
         End If
+        chkHideResult.Checked = dt.Rows(0).Item("TSC_RESULTHIDE").ToString = "Y"
 
         Dim dtTechnicanDefault As DataTable
         dtTechnicanDefault = _labBLL.GetDefaultLabTechnician(Session("UserCode"))
@@ -1032,7 +1033,7 @@ Partial Class LR_ResultEntryFormatedForm
       Dim EMRDTO As New HospitalSettingsDto
 
       EMRDTO = BLL.GetHospitalSettings()
-      _genFun.ConvertToDate(billdate, billDate1, "dd/MM/yyyy hh:mm:ss tt")
+      _genFun.ConvertToDate(billdate, billDate1, "dd/MM/yyyy")
       Dim billdateimg As String = billDate1.ToString("ddMMyyyyhhmmss")
       ddt = New PatientFileBLL().GetScannedFilePath(ptno)
 

@@ -46,7 +46,7 @@ Namespace Cylaza.Sysatro.CAS.Core
         " pt.ptn_yearage, pt.ptn_monthage, pt.ptn_dayage, doc.doc_name, bm.pt_no, bm.bmc_ipop, h.mhc_name AS hospitalname," &
         " testresult.smc_slno, justify_hours(date_trunc('minute', now() - testresult.tsc_sampletime))::text AS elapsetime," &
         " (extract(epoch FROM now() - testresult.tsc_sampletime) / 60)::int AS actelapsetime, pd.pdn_duration," &
-        " testresult.tsc_worklistno, testresult.tsc_checked, testresult.tsc_panic, testresult.tsc_abnormal, testresult.lt_code," &
+        " testresult.tsc_worklistno, testresult.tsc_checked, testresult.tsc_panic, testresult.tsc_abnormal, testresult.tsc_resulthide, testresult.lt_code," &
         " pd.pdc_desc AS mainprocedure, bm.bmc_docode, pt.sa_code, ref.doc_name AS refdocotr" &
         " FROM testresult JOIN billmast bm ON bm.bmc_slno = testresult.bmc_slno JOIN patient pt ON pt.pt_no = bm.pt_no" &
         " LEFT JOIN salutation sa ON sa.sa_code = pt.sa_code LEFT JOIN doctor doc ON doc.do_code = bm.do_code" &

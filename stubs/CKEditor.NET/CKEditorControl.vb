@@ -23,7 +23,7 @@ Namespace CKEditor.NET
       MyBase.OnPreRender(e)
       Dim json As New JavaScriptSerializer()
       If config.toolbar IsNot Nothing Then ViewState("toolbar") = json.Serialize(config.toolbar)
-      Dim settings As String = "{height:" & json.Serialize(Height.ToString()) & ",extraPlugins:" & json.Serialize(ExtraPlugins)
+      Dim settings As String = "{versionCheck:false,height:" & json.Serialize(Height.ToString()) & ",extraPlugins:" & json.Serialize(ExtraPlugins)
       If ViewState("toolbar") IsNot Nothing Then settings &= ",toolbar:" & ViewState("toolbar")
       settings &= "}"
       Dim id As String = json.Serialize(ClientID)
