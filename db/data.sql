@@ -34,11 +34,12 @@ INSERT INTO formatedform (reportname, datatype, pd_code, status, src_htmldata, f
 INSERT INTO billmast VALUES ('1001', 'BL/26/1001', '2026-12-01 10:30', 'P1001', 'H1', 'I', 'D01', 'D05'),
   ('1002', 'BL/26/1002', '2026-12-02 09:15', 'P1002', 'H1', 'O', 'D05', NULL),
   ('1003', 'BL/26/1003', '2026-12-03 11:45', 'P1003', 'H1', 'O', 'D01', NULL);
--- 1001/1: no result, sample past its duration (red). 1001/2: saved HTML result, past half its duration (yellow).
+-- 1001/1: no result, sample past its duration (red). 1001/2: saved HTML result, past half its duration (yellow). 1001/3: no result.
 -- 1002/1: saved RTF result, hidden. 1002/2: verified. 1002/3: blocked. 1003/1: no result.
 INSERT INTO testresult (bmc_slno, bmc_cnt, pd_code, tsc_pdcodesub, ou_code, smc_slno, tsc_worklistno, tsc_sampletime, tsc_checked, tsc_panic, tsc_abnormal, tsc_resulthide, tsc_printed, tsc_verified, lt_code) VALUES
   ('1001', 1, 'R01', 'R01', 'RAD', 'S1001', 'W101', now() - interval '3 hours', 'N', 'N', 'N', 'N', 'N', 'N', NULL),
   ('1001', 2, 'R02', 'R02', 'RAD', 'S1002', 'W102', now() - interval '2 days', 'P', 'Y', 'Y', 'N', 'N', 'N', 'LT02'),
+  ('1001', 3, 'R03', 'R03', 'RAD', 'S1003', 'W103', now() - interval '10 minutes', 'N', 'N', 'N', 'N', 'N', 'N', NULL),
   ('1002', 1, 'R03', 'R03', 'RAD', 'S2001', 'W201', now() - interval '30 minutes', 'N', 'N', 'N', 'Y', 'N', 'N', 'LT03'),
   ('1002', 2, 'L01', 'L01', 'LAB', 'S2002', 'W202', now() - interval '1 day', 'N', 'N', 'N', 'N', 'N', 'Y', 'LT01'),
   ('1002', 3, 'R02', 'R02', 'RAD', 'S2003', 'W203', now() - interval '1 day', 'N', 'N', 'N', 'N', 'B', 'N', NULL),

@@ -338,7 +338,7 @@ Partial Class LR_ResultEntryFormatedForm
       If flag1 = 0 Then
         btnPrint.Disabled = True
       Else
-        If Len(Trim(hidScanNo.Value.Trim)) > 0 Then
+        If Val(hidScanNo.Value) > 0 Then
           btnPrint.Disabled = False
         Else
           btnPrint.Disabled = True
