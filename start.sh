@@ -6,19 +6,20 @@ set -euo pipefail
 ROOT=$(cd "$(dirname "$0")" && pwd)
 RUN="$ROOT/.run"
 PGBIN=/usr/lib/postgresql/15/bin
+# PostgreSQL runs as its own user, so its folder lies where that user can reach whatever the checkout's path.
+PGDIR="/tmp/formatted-result-pg-$(printf %s "$ROOT" | md5sum | cut -c1-8)"
 mkdir -p "$RUN/ftp/store2" "$RUN/nginx-tmp"
-chmod 777 "$RUN/nginx-tmp"
 
 dotnet build "$ROOT/src/App.vbproj" -nologo -v q
 
 # PostgreSQL
-if [ ! -d "$RUN/pg" ]; then
-  install -d -o postgres -g postgres "$RUN/pg"
-  runuser -u postgres -- "$PGBIN/initdb" -D "$RUN/pg/data" -A trust -U postgres >/dev/null
+if [ ! -d "$PGDIR" ]; then
+  install -d -o postgres -g postgres "$PGDIR"
+  runuser -u postgres -- "$PGBIN/initdb" -D "$PGDIR/data" -A trust -U postgres >/dev/null
 fi
-if ! runuser -u postgres -- "$PGBIN/pg_ctl" -D "$RUN/pg/data" status >/dev/null; then
-  runuser -u postgres -- "$PGBIN/pg_ctl" -D "$RUN/pg/data" -l "$RUN/pg/log" -w \
-    -o "-p 5433 -k $RUN/pg -c listen_addresses=127.0.0.1" start >/dev/null
+if ! runuser -u postgres -- "$PGBIN/pg_ctl" -D "$PGDIR/data" status >/dev/null; then
+  runuser -u postgres -- "$PGBIN/pg_ctl" -D "$PGDIR/data" -l "$PGDIR/log" -w \
+    -o "-p 5433 -k $PGDIR -c listen_addresses=127.0.0.1" start >/dev/null
 fi
 PSQL="psql -h 127.0.0.1 -p 5433 -U postgres -v ON_ERROR_STOP=1 -q"
 if [ "${1:-}" = "--reset" ]; then $PSQL -c "DROP DATABASE IF EXISTS lab WITH (FORCE)"; fi
@@ -43,6 +44,7 @@ MONO_IOMAP=all PATH="$ROOT/stubs:$PATH" nohup fastcgi-mono-server4 /applications
   /socket=tcp:127.0.0.1:9000 >"$RUN/fastcgi.log" 2>&1 &
 echo $! >"$RUN/fastcgi.pid"
 cat >"$RUN/nginx.conf" <<CONF
+user root;
 worker_processes 1;
 pid $RUN/nginx.pid;
 error_log $RUN/nginx-error.log;
@@ -80,7 +82,8 @@ curl -fs -o /dev/null http://127.0.0.1:8085/Login.aspx || { echo "the site did n
 URL=http://127.0.0.1:8085
 echo "Sign in: $URL/Login.aspx (user U01 or U02)"
 for t in "R&BmcSlno=1001&bmcCnt=1&PdCode=R01&Pdsubcode=R01" "R&BmcSlno=1001&bmcCnt=2&PdCode=R02&Pdsubcode=R02" \
-         "R&BmcSlno=1002&bmcCnt=1&PdCode=R03&Pdsubcode=R03" "L&BmcSlno=1002&bmcCnt=2&PdCode=L01&Pdsubcode=L01" \
+         "R&BmcSlno=1001&bmcCnt=3&PdCode=R03&Pdsubcode=R03" "R&BmcSlno=1002&bmcCnt=1&PdCode=R03&Pdsubcode=R03" \
+         "L&BmcSlno=1002&bmcCnt=2&PdCode=L01&Pdsubcode=L01" \
          "R&BmcSlno=1002&bmcCnt=3&PdCode=R02&Pdsubcode=R02" "R&BmcSlno=1003&bmcCnt=1&PdCode=R01&Pdsubcode=R01"; do
   echo "Result entry: $URL/LabResult/ResultEntryFormatedForm.aspx?Result=$t"
 done
