@@ -6,7 +6,7 @@ Namespace Cylaza.Sysatro.CAS.Core
   Public Class DoctorBLL
     Public Function RetrieveAsDt(ByVal criteria As Criteria, ByVal orderBy As String) As DataTable
       Using cn As NpgsqlConnection = DataAccess.Open()
-        Dim cmd As NpgsqlCommand = DataAccess.Command(cn, "", New Object() {})
+        Dim cmd As New NpgsqlCommand("", cn)
         cmd.CommandText = "SELECT * FROM (SELECT do_code AS ""DoCode"", doc_name AS ""DocName"", doc_active AS ""Active"" FROM doctor) d" &
           " WHERE " & criteria.ToSql(cmd) & " ORDER BY " & If(orderBy = "", """DocName""", orderBy)
         Return DataAccess.Fill(cmd)
