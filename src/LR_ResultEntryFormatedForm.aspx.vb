@@ -712,6 +712,7 @@ Partial Class LR_ResultEntryFormatedForm
       Select Case fixSelectedText
         Case vbCr, vbLf
           fixSelectedText = "<br />"
+          i += "<br />".Length - 1
           Exit Select
         Case "&"
           fixSelectedText = "&amp;"
@@ -731,6 +732,7 @@ Partial Class LR_ResultEntryFormatedForm
           Exit Select
       End Select
       rtf.SelectedText = fixSelectedText
+      html += fixSelectedText
       i += 1
     End While
 
