@@ -28,7 +28,8 @@ function ShowList(input, type) {
         list = $('<div class="AutoList" style="position: absolute; background: #fff; border: 1px solid #999; z-index: 1000; max-height: 250px; overflow: auto;"></div>')
             .attr('id', input.id + 'List').insertAfter(input);
     }
-    CallPageMethod('LoadAjax', { paramData: { Type: type, sFilter: input.value, ResultType: sResult } }, function (html) { list.html(html).show(); });
+    var text = input.value;
+    CallPageMethod('LoadAjax', { paramData: { Type: type, sFilter: text, ResultType: sResult } }, function (html) { if (input.value == text) list.html(html).show(); });
 }
 
 function HideLists() {
