@@ -1,5 +1,5 @@
 ''' <summary>The page's RTF to HTML call on a RichTextBox, which loads only under Mono: a short program is compiled
-''' with Roslyn's vbc.exe against src/bin/App.dll and run with xvfb-run.</summary>
+''' with stubs/vbnc (Roslyn's vbc.exe) against src/bin/App.dll and run with xvfb-run.</summary>
 Public Class FromRtfTests
   <Fact>
   Public Sub TurnsBoldItalicSpecialCharactersAndLinesIntoHtml()
@@ -13,9 +13,7 @@ Public Class FromRtfTests
       "    box.Rtf = ""{\rtf1\ansi\deff0{\fonttbl{\f0 Arial;}}\f0\fs24 One {\b strong} & {\i slanted}\par next row\par}""" & vbLf &
       "    Console.Write(LR_ResultEntryFormatedForm.FromRtf(box))" & vbLf & "  End Sub" & vbLf & "End Module" & vbLf)
     Dim bin As String = IO.Path.Combine(repo, "src", "bin"), mono As String = "/usr/lib/mono/4.5/"
-    Dim vbc As String = IO.Path.Combine(If(Environment.GetEnvironmentVariable("NUGET_PACKAGES"), IO.Path.Combine(Environment.GetEnvironmentVariable("HOME"), ".nuget", "packages")),
-                                        "microsoft.net.compilers.toolset", "4.14.0", "tasks", "net472", "vbc.exe")
-    Run(work, "mono", $"{vbc} -nologo -sdkpath:{mono} -r:{bin}/App.dll -r:{mono}System.Windows.Forms.dll -r:{mono}System.Web.dll -r:{mono}System.Drawing.dll -out:P.exe P.vb", bin)
+    Run(work, IO.Path.Combine(repo, "stubs", "vbnc"), $"-nologo -sdkpath:{mono} -r:{bin}/App.dll -r:{mono}System.Windows.Forms.dll -r:{mono}System.Web.dll -r:{mono}System.Drawing.dll -out:P.exe P.vb", bin)
     Dim html As String = Run(work, "xvfb-run", "-a mono P.exe", bin)
     Assert.Contains("One&nbsp;<b>strong</b>&nbsp;&amp;&nbsp;<i>slanted</i><br />next&nbsp;row<br />", html)
   End Sub
