@@ -43,7 +43,7 @@ CREATE TABLE formatedform (
   formateddata text, formatedimp text, formatedfooter text);
 CREATE TABLE billmast (
   bmc_slno varchar(20) PRIMARY KEY, bm_no varchar(20) NOT NULL, bmd_date timestamp NOT NULL, pt_no varchar(20) NOT NULL REFERENCES patient,
-  mh_code varchar(10) NOT NULL REFERENCES hospital, bmc_ipop varchar(1) NOT NULL DEFAULT 'O',
+  mh_code varchar(10) NOT NULL REFERENCES hospital, bmc_ipop varchar(1) DEFAULT 'O',
   do_code varchar(10) REFERENCES doctor, bmc_docode varchar(10) REFERENCES doctor);
 -- One test of a bill line. tsc_checked P: provisional; tsc_printed B: blocked; tsc_verified Y: verified.
 CREATE TABLE testresult (

@@ -156,7 +156,7 @@ Partial Class LR_ResultEntryFormatedForm
 
         DivDoctor.InnerText = IIf(Not IsDBNull(dt.Rows(0).Item("DOC_NAME")), dt.Rows(0).Item("DOC_NAME"), "")
         DivPtId.InnerText = IIf(Not IsDBNull(dt.Rows(0).Item("PT_NO")), dt.Rows(0).Item("PT_NO"), "")
-        If Not IsNothing(dt.Rows(0).Item("BMC_IPOP")) Then
+        If Not IsDBNull(dt.Rows(0).Item("BMC_IPOP")) Then
           If dt.Rows(0).Item("BMC_IPOP").Trim.Length > 0 Then
 
             Select Case dt.Rows(0).Item("BMC_IPOP").Trim
@@ -420,7 +420,7 @@ Partial Class LR_ResultEntryFormatedForm
             Str.AppendLine("<Ul>")
           End If
           For Each row As DataRow In dt.Rows
-            Str.AppendLine("<li><a href=""javascript:InsertForm('" & row.Item("DATATYPE") & "-" & row.Item("REPORTNAME").ToString.Replace("'", "''") & "','" & row.Item("REPORTNAME").ToString.Replace("'", "''") & "','" & row.Item("FORMID") & "');"">" & System.Text.RegularExpressions.Regex.Replace(row.Item("DATATYPE") & "-" & row.Item("REPORTNAME").ToString.Replace("'", "''"), paramData("sFilter").Replace(".", "\.").Replace("'", "''"), "<span style='color:red'>" & paramData("sFilter").ToString.Replace("'", "''") & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+            Str.AppendLine("<li><a href=""javascript:InsertForm('" & row.Item("DATATYPE") & "-" & row.Item("REPORTNAME").ToString.Replace("'", "\'") & "','" & row.Item("REPORTNAME").ToString.Replace("'", "\'") & "','" & row.Item("FORMID") & "');"">" & System.Text.RegularExpressions.Regex.Replace(row.Item("DATATYPE") & "-" & row.Item("REPORTNAME").ToString.Replace("'", "''"), Regex.Escape(paramData("sFilter")).Replace("'", "''"), "<span style='color:red'>" & paramData("sFilter").ToString.Replace("'", "''") & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
           Next
           If dt.Rows.Count > 0 Then
             Str.AppendLine("</Ul>")
@@ -436,7 +436,7 @@ Partial Class LR_ResultEntryFormatedForm
           If dt.Rows.Count > 0 Then
             Str.AppendLine("<Ul>")
             For Each row As DataRow In dt.Rows
-              Str.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTechnicians('" & row.Item("LTC_DESC") & "','" & row.Item("LT_CODE") & "');"">" & System.Text.RegularExpressions.Regex.Replace(row.Item("LTC_DESC").ToString, paramData("sFilter").Replace(".", "\."), "<span style='color:red'>" & paramData("sFilter") & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+              Str.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTechnicians('" & row.Item("LTC_DESC").ToString.Replace("'", "\'") & "','" & row.Item("LT_CODE") & "');"">" & System.Text.RegularExpressions.Regex.Replace(row.Item("LTC_DESC").ToString, Regex.Escape(paramData("sFilter")), "<span style='color:red'>" & paramData("sFilter") & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
             Next
             Str.AppendLine("</Ul>")
           Else
@@ -461,7 +461,7 @@ Partial Class LR_ResultEntryFormatedForm
               If dt.Rows.Count > 0 Then
                 Str.AppendLine("<Ul>")
                 For Each row As DataRow In dt.Rows
-                  Str.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & row.Item("DOC_NAME") & "','" & row.Item("DO_CODE") & "');"">" & System.Text.RegularExpressions.Regex.Replace(row.Item("DOC_NAME").ToString, paramData("sFilter").Replace(".", "\."), "<span style='color:red'>" & paramData("sFilter") & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                  Str.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & row.Item("DOC_NAME").ToString.Replace("'", "\'") & "','" & row.Item("DO_CODE") & "');"">" & System.Text.RegularExpressions.Regex.Replace(row.Item("DOC_NAME").ToString, Regex.Escape(paramData("sFilter")), "<span style='color:red'>" & paramData("sFilter") & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
                 Next
                 Str.AppendLine("</Ul>")
               Else
@@ -480,7 +480,7 @@ Partial Class LR_ResultEntryFormatedForm
                 Str.AppendLine("<Ul>")
               End If
               For Each row As DataRow In dt.Rows
-                Str.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & row.Item("DocName") & "','" & row.Item("DoCode") & "');"">" & System.Text.RegularExpressions.Regex.Replace(row.Item("DocName").ToString, paramData("sFilter").Replace(".", "\."), "<span style='color:red'>" & paramData("sFilter") & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                Str.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & row.Item("DocName").ToString.Replace("'", "\'") & "','" & row.Item("DoCode") & "');"">" & System.Text.RegularExpressions.Regex.Replace(row.Item("DocName").ToString, Regex.Escape(paramData("sFilter")), "<span style='color:red'>" & paramData("sFilter") & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
               Next
               If dt.Rows.Count > 0 Then
                 Str.AppendLine("</Ul>")
@@ -1023,7 +1023,7 @@ Partial Class LR_ResultEntryFormatedForm
     Dim Fn As New Dictionary(Of String, String)
     Dim billDate1 As Date
     Try
-      If Not IsPlainName(ext) OrElse Not IsPlainName(ptno) OrElse Not IsPlainName(bmcslno) OrElse Not IsAllowedFileType(ext) Then
+      If Len(HttpContext.Current.Session("UserCode")) <= 0 OrElse Not IsPlainName(ext) OrElse Not IsPlainName(ptno) OrElse Not IsPlainName(bmcslno) OrElse Not IsAllowedFileType(ext) Then
         Fn.Add("Flag", "Failure")
         Return Fn
       End If
@@ -1220,10 +1220,11 @@ Partial Class LR_ResultEntryFormatedForm
       End Using
 
       request.ContentLength = bytes.Length
-      Dim requestStream As Stream = request.GetRequestStream()
-      requestStream.Write(bytes, 0, bytes.Length)
-      requestStream.Close()
+      Using requestStream As Stream = request.GetRequestStream()
+        requestStream.Write(bytes, 0, bytes.Length)
+      End Using
       Dim response As FtpWebResponse = DirectCast(request.GetResponse(), FtpWebResponse)
+      response.Close()
 
       If New IO.FileInfo(filename).Exists Then
         IO.File.Delete(filename)
@@ -1250,7 +1251,7 @@ Partial Class LR_ResultEntryFormatedForm
     Dim imagePwd As String = ""
     Dim mm As String = ""
     Try
-      If Not IsPlainName(imageName) OrElse Not IsPlainName(ptno) Then
+      If Len(HttpContext.Current.Session("UserCode")) <= 0 OrElse Not IsPlainName(imageName) OrElse Not IsPlainName(ptno) Then
         Return "Failure"
       End If
 
@@ -1311,7 +1312,7 @@ Partial Class LR_ResultEntryFormatedForm
       Else
 
         filePathError.Close()
-
+        Return "Failure"
 
       End If
 

@@ -34,13 +34,15 @@ Public Class AttachmentTests
   <Fact>
   Public Sub DeleteRemovesFileAndRow()
     Dim web As New Site("U01")
-    Assert.Equal("Success", Upload(web, "jpg", "P1001", "1001", "01/12/2026"))
-    Dim image As String = Thumbnails(web, Site.Entry("R", "1001", 1, "R01")).Last()
+    Assert.Equal("Success", Upload(web, "jpg", "P1003", "1003", "03/12/2026"))
+    Dim image As String = Thumbnails(web, Site.Entry("R", "1003", 1, "R01")).Last()
     Dim fileName As String = image.Substring(image.LastIndexOf("/") + 1)
-    Assert.Equal("Success", web.PageMethod("DeleteImage", New With {.imageName = fileName, .ptno = "P1001", .bmcslno = "1001", .pdcode = "R01"}).GetString())
+    Assert.Equal("Failure", New Site().PageMethod("DeleteImage", New With {.imageName = fileName, .ptno = "P1003", .bmcslno = "1003", .pdcode = "R01"}).GetString())
+    Assert.Equal(Png, web.Client.GetByteArrayAsync(image).Result)
+    Assert.Equal("Success", web.PageMethod("DeleteImage", New With {.imageName = fileName, .ptno = "P1003", .bmcslno = "1003", .pdcode = "R01"}).GetString())
     Assert.Equal("0", Site.Db("SELECT count(*) FROM radiologyattachment WHERE rac_filename = @p0", fileName))
     Assert.Equal(Net.HttpStatusCode.NotFound, web.Client.GetAsync(image).Result.StatusCode)
-    Assert.DoesNotContain(image, Thumbnails(web, Site.Entry("R", "1001", 1, "R01")))
+    Assert.DoesNotContain(image, Thumbnails(web, Site.Entry("R", "1003", 1, "R01")))
   End Sub
 
   <Fact>
@@ -48,6 +50,7 @@ Public Class AttachmentTests
     Dim web As New Site("U01")
     Dim before As String = Site.Db("SELECT count(*) FROM radiologyattachment")
     Assert.Equal("Failure", Upload(web, "txt", "P1001", "1001", "01/12/2026"))
+    Assert.Equal("Failure", Upload(New Site(), "png", "P1003", "1003", "03/12/2026"))
     Assert.Equal("Failure", Upload(web, "png", "../P1001", "1001", "01/12/2026"))
     Assert.Equal("Failure", Upload(web, "png", "P1001", "10/01", "01/12/2026"))
     Assert.Equal("Failure", web.PageMethod("DeleteImage", New With {.imageName = "../x.png", .ptno = "P1001", .bmcslno = "1001", .pdcode = "R01"}).GetString())

@@ -68,6 +68,19 @@ Public Class OpenScreenTests
   End Sub
 
   <Fact>
+  Public Sub OpensWhenTheBillHasNoIpOp()
+    Site.Db("UPDATE billmast SET bmc_ipop = NULL WHERE bmc_slno = '1003'")
+    Try
+      Dim html As String = New Site("U01").Get(Site.Entry("R", "1003", 1, "R01"))
+      Assert.DoesNotContain("Error on loading result", html)
+      Assert.Equal("", Site.Text(html, "DivpatType"))
+      Assert.Equal("Female/3 M 12 D", Site.Text(html, "DivPtAge"))
+    Finally
+      Site.Db("UPDATE billmast SET bmc_ipop = 'O' WHERE bmc_slno = '1003'")
+    End Try
+  End Sub
+
+  <Fact>
   Public Sub WithoutSessionGoesToSignInAndBack()
     Dim web As New Site()
     Dim response As HttpResponseMessage = web.Client.GetAsync(Site.Root & Site.Entry("R", "1001", 2, "R02")).Result
