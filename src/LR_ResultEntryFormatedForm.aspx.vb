@@ -354,7 +354,7 @@ Partial Class LR_ResultEntryFormatedForm
 
 #Region "Run Script"
   Private Sub RunScript(ByVal Script As String)
-    ScriptManager.RegisterClientScriptBlock(Page, Me.[GetType](), DateTime.Now.ToString("yyyyMMddHHmmss") & Rnd(1500), Script, True)
+    ScriptManager.RegisterClientScriptBlock(Page, Me.GetType(), DateTime.Now.ToString("yyyyMMddHHmmss") & Rnd(1500), Script, True)
   End Sub
 #End Region
 
@@ -420,7 +420,7 @@ Partial Class LR_ResultEntryFormatedForm
             Str.AppendLine("<Ul>")
           End If
           For Each row As DataRow In dt.Rows
-            Str.AppendLine("<li><a href=""javascript:InsertForm('" & row.Item("DATATYPE") & "-" & row.Item("REPORTNAME").ToString.Replace("'", "\'") & "','" & row.Item("REPORTNAME").ToString.Replace("'", "\'") & "','" & row.Item("FORMID") & "');"">" & System.Text.RegularExpressions.Regex.Replace(row.Item("DATATYPE") & "-" & row.Item("REPORTNAME").ToString.Replace("'", "''"), Regex.Escape(paramData("sFilter")).Replace("'", "''"), "<span style='color:red'>" & paramData("sFilter").ToString.Replace("'", "''") & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+            Str.AppendLine("<li><a href=""javascript:InsertForm('" & row.Item("DATATYPE") & "-" & row.Item("REPORTNAME").ToString.Replace("'", "\'") & "','" & row.Item("REPORTNAME").ToString.Replace("'", "\'") & "','" & row.Item("FORMID") & "');"">" & System.Text.RegularExpressions.Regex.Replace(row.Item("DATATYPE") & "-" & row.Item("REPORTNAME").ToString.Replace("'", "''"), Regex.Escape(paramData("sFilter")).Replace("'", "''"), "<span style='color:red'>" & paramData("sFilter").Replace("'", "''") & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
           Next
           If dt.Rows.Count > 0 Then
             Str.AppendLine("</Ul>")
@@ -511,7 +511,7 @@ Partial Class LR_ResultEntryFormatedForm
       End If
 
       If Not IsNothing(Me.ViewState("Madatory")) AndAlso DirectCast(Me.ViewState("Madatory"), DataTable).Select("[MDC_SCREEN]='FORMATTED FORM RESULT ENTRY' AND [MDC_FIELD]='SRC_RADDOCODE'").Count > 0 Then
-        If txtAprovDoctor.Value.Trim.Length <= 0 And hidAprovDoctor.Value.Trim.Trim.Length <= 0 Then
+        If txtAprovDoctor.Value.Trim.Length <= 0 And hidAprovDoctor.Value.Trim.Length <= 0 Then
           RunScript("ShowError('Warning','Please select approved doctor');")
           txtAprovDoctor.Focus()
 
@@ -671,7 +671,7 @@ Partial Class LR_ResultEntryFormatedForm
     While i < rtf.Text.Length
 
 
-      rtf.[Select](i, 1)
+      rtf.Select(i, 1)
 
       If rtf.SelectionFont.Bold AndAlso IsBold = False Then
         html += "<b>"
@@ -713,23 +713,18 @@ Partial Class LR_ResultEntryFormatedForm
         Case vbCr, vbLf
           fixSelectedText = "<br />"
           i += "<br />".Length - 1
-          Exit Select
         Case "&"
           fixSelectedText = "&amp;"
           i += "&amp;".Length - 1
-          Exit Select
         Case "<"
           fixSelectedText = "&lt;"
           i += "&lt;".Length - 1
-          Exit Select
         Case ">"
           fixSelectedText = "&gt;"
           i += "&gt;".Length - 1
-          Exit Select
         Case " "
           fixSelectedText = "&nbsp;"
           i += "&nbsp;".Length - 1
-          Exit Select
       End Select
       rtf.SelectedText = fixSelectedText
       html += fixSelectedText
@@ -1097,9 +1092,9 @@ Partial Class LR_ResultEntryFormatedForm
             Dim attDTO As New RadiologyAttachmentDTO
 
             With attDTO
-              .PdCode = pdcode.Trim.ToString()
-              .Ptno = ptno.Trim.ToString()
-              .BmcSlno = bmcslno.Trim.ToString()
+              .PdCode = pdcode.Trim
+              .Ptno = ptno.Trim
+              .BmcSlno = bmcslno.Trim
               .FileName = filename & "." & ext
 
             End With
@@ -1209,10 +1204,10 @@ Partial Class LR_ResultEntryFormatedForm
 
       request.KeepAlive = False
 
-      Dim bytes As [Byte]()
+      Dim bytes As Byte()
 
       Using fsSource As FileStream = New FileStream(filename, FileMode.Open)
-        bytes = New [Byte](fsSource.Length - 1) {}
+        bytes = New Byte(fsSource.Length - 1) {}
         fsSource.Read(bytes, 0, fsSource.Length)
         fsSource.Flush()
         fsSource.Close()
