@@ -54,12 +54,9 @@ Partial Class LR_ResultEntryFormatedForm
   Private Sub LoadRights()
     Dim ObjMenuBLL As New MenuBLL
     Dim dtData As New DataTable
-    Dim Str As New StringBuilder
-    Dim STRFINAL As String = ""
     dtData = ObjMenuBLL.GetUserMenuData(Session("HoCode"), Session("UserCode"), Session("UserName"), "LR", "S", "")
     Me.ViewState("Rights") = dtData
     Dim labBll As New LabResultBLL
-    Dim _genFun As New GenFunction
     Dim paramBO As New LABParameterSettingDTO
     _genFun.CheckSession()
     paramBO = labBll.GetLabParameter(Session("HoCode"), Session("LbCode"))
@@ -84,7 +81,6 @@ Partial Class LR_ResultEntryFormatedForm
     Dim labBll As New LabResultBLL
     Dim dt As New DataTable
     dt = labBll.GetFormatedReportType()
-    Dim listitem As ListItem
     dt.Clear()
     If Not IsNothing(Request("Result")) Then
 
@@ -106,7 +102,6 @@ Partial Class LR_ResultEntryFormatedForm
   ''' <remarks></remarks>
   Private Sub LoadLabResult()
     Try
-      Dim dtSampleData As New DataTable
       Dim dt As New DataTable
       Dim BmcSlno As String
       Dim BmcCnt As String
@@ -119,11 +114,9 @@ Partial Class LR_ResultEntryFormatedForm
       labcode = Session("LbCode").ToString.Trim()
       PDcode = Request("PdCode") ' HidPD_CODE.Value.Trim
       pdsubcode = Request("Pdsubcode")
-      sCriteria = ""
       sCriteria = sCriteria & "AND  testresult.TSC_PDCODESUB = '" & pdsubcode.Trim.Replace("'", "''") & "'"
       HidBmcSlno.Value = BmcSlno
       HidBmcCnt.Value = BmcCnt
-      Dim DT1 As New DataTable
       Dim ptname, PtAgeSex, PtSex As String
 
       ptname = ""
@@ -311,7 +304,6 @@ Partial Class LR_ResultEntryFormatedForm
       'Disabled filter added
       Dim flag As Integer = 0
 
-      flag = 0
       flag = DirectCast(Me.ViewState("Rights"), DataTable).Select("CMENU_UNIQUEID='ALLOW_LABTECH_CHANGE'").Count
 
       If flag > 0 Then
@@ -320,7 +312,6 @@ Partial Class LR_ResultEntryFormatedForm
         txtLbTechnican.Disabled = True
       End If
 
-      flag = 0
 
       flag = DirectCast(Me.ViewState("Rights"), DataTable).Select("CMENU_UNIQUEID='FORMATFRMPRNT_BEFOREAPRVL'").Count
 
@@ -330,7 +321,6 @@ Partial Class LR_ResultEntryFormatedForm
         btnPrint.Disabled = True
       End If
 
-      flag = 0
       Dim flag1 As Integer = 0
 
       flag1 = DirectCast(Me.ViewState("Rights"), DataTable).Select("CMENU_UNIQUEID='ALLOW_TO_VIEW_HIDDEN_RESU'").Count
@@ -579,9 +569,6 @@ Partial Class LR_ResultEntryFormatedForm
         If dtVerify.Rows.Count > 0 Then
           Dim flag As Integer = 0
 
-          flag = 0
-
-          flag = 0
           flag = DirectCast(Me.ViewState("Rights"), DataTable).Select("CMENU_UNIQUEID='ALLOW_TO_VIEW_HIDDEN_RESU'").Count
 
           Dim flg1 As Integer = dtVerify.Select("tsc_resulthide='Y'").Count
@@ -762,8 +749,6 @@ Partial Class LR_ResultEntryFormatedForm
       End If
 
     Catch ex As Exception
-      Dim _genFun As New GenFunction
-
       _genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name() & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
       RunScript("ShowError('Warning','Failed to load labresult');")
       Return Nothing
@@ -801,7 +786,6 @@ Partial Class LR_ResultEntryFormatedForm
       If dtReuslt.Rows.Count > 0 Then
         Dim flag As Integer = 0
 
-        flag = 0
         flag = DirectCast(Me.ViewState("Rights"), DataTable).Select("CMENU_UNIQUEID='ALLOW_TO_VIEW_HIDDEN_RESU'").Count
 
         Dim flg1 As Integer = dtReuslt.Select("tsc_resulthide='Y'").Count
@@ -879,13 +863,6 @@ Partial Class LR_ResultEntryFormatedForm
 #Region "Attachments"
 
   Private Sub LoadAttachments()
-    Dim BmcSlno As String = ""
-    Dim BmcCnt As String = ""
-    Dim BmNo As String = ""
-    Dim ptId As String = ""
-
-    Dim ptName As String = ""
-    Dim filepath As String = ""
     Dim dt As New DataTable
     dt.Columns.Add("File")
     dt.Columns.Add("VirtualPath")
@@ -1007,9 +984,6 @@ Partial Class LR_ResultEntryFormatedForm
     Dim s As New System.IO.MemoryStream(b64, 0, b64.Length)
     s.Write(b64, 0, b64.Length)
 
-    Const path As String = "images/progress.gif"
-
-    Dim imageUrl As String = ""
     Dim imagepath As String = ""
     Dim imageuser As String = ""
     Dim imagePwd As String = ""
@@ -1332,18 +1306,14 @@ Partial Class LR_ResultEntryFormatedForm
         txtAprovDoctor.Attributes.Remove("class")
       End If
     Catch ex As Exception
-      Dim _genfun As New GenFunction
-      _genfun.RunScript(Me, "ShowError('Warning','Failed to load mandatory fields !');", True)
-      _genfun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name() & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+      _genFun.RunScript(Me, "ShowError('Warning','Failed to load mandatory fields !');", True)
+      _genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name() & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
     End Try
   End Sub
 
   Protected Sub btnViewpreResult_ServerClick(sender As Object, e As EventArgs) Handles btnViewpreResult.ServerClick
-    Dim _genFun As New GenFunction
-
     Try
       Dim BmcSlno = Request("BmcSlno")
-      Dim tableResult As New Table
       Dim dtNo As DataTable
       Dim BLL As New MenuBLL
       dtNo = BLL.GetUserMenuData(HttpContext.Current.Session("HoCode"), HttpContext.Current.Session("UserCode"), HttpContext.Current.Session("UserName"), "LR", "S", "")
