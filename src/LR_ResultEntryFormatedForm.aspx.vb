@@ -23,18 +23,18 @@ Partial Class LR_ResultEntryFormatedForm
     _genFun.CheckSession()
     If Not IsPostBack Then
       hidScanNo.Value = 0
-      Dim Toobarlist As New ArrayList
+      Dim ToolbarList As New ArrayList
 
-      Toobarlist.Add(New String() {"Bold", "Italic", "Underline", "Strike", "-", "Subscript", "Superscript"})
-      Toobarlist.Add(New String() {"JustifyLeft", "JustifyCenter", "JustifyRight", "JustifyBlock"})
-      Toobarlist.Add(New String() {"Styles", "Format", "Font", "FontSize"})
-      Toobarlist.Add(New String() {"TextColor", "BGColor"})
-      Toobarlist.Add(New String() {"NumberedList", "BulletedList", "-", "Outdent", "Indent", "Blockquote", "CreateDiv", "IndentBlock"})
+      ToolbarList.Add(New String() {"Bold", "Italic", "Underline", "Strike", "-", "Subscript", "Superscript"})
+      ToolbarList.Add(New String() {"JustifyLeft", "JustifyCenter", "JustifyRight", "JustifyBlock"})
+      ToolbarList.Add(New String() {"Styles", "Format", "Font", "FontSize"})
+      ToolbarList.Add(New String() {"TextColor", "BGColor"})
+      ToolbarList.Add(New String() {"NumberedList", "BulletedList", "-", "Outdent", "Indent", "Blockquote", "CreateDiv", "IndentBlock"})
 
 
-      txtImpression.config.toolbar = Toobarlist.ToArray
-      txtFooterNote.config.toolbar = Toobarlist.ToArray
-      Toobarlist = Nothing
+      txtImpression.config.toolbar = ToolbarList.ToArray
+      txtFooterNote.config.toolbar = ToolbarList.ToArray
+      ToolbarList = Nothing
 
       LoadRights()
       FillCompos()
@@ -780,15 +780,15 @@ Partial Class LR_ResultEntryFormatedForm
     Try
       Dim dtPrint As New DataTable
       Dim LbBll As New LabResultBLL
-      Dim dtReuslt As New DataTable
+      Dim dtResult As New DataTable
       'step 1 get results
-      dtReuslt = LbBll.GetResultVerification("", HttpContext.Current.Session("lbCode"), " and TESTRESULT.PDC_TESTREPTYPE in ('R')  and testresult.BMC_CNT='" & Replace(Request("bmcCnt"), "'", "''") & "'", HttpContext.Current.Session("HoCode"), Request("BmcSlno"), "", False, False, False, "")
-      If dtReuslt.Rows.Count > 0 Then
+      dtResult = LbBll.GetResultVerification("", HttpContext.Current.Session("lbCode"), " and TESTRESULT.PDC_TESTREPTYPE in ('R')  and testresult.BMC_CNT='" & Replace(Request("bmcCnt"), "'", "''") & "'", HttpContext.Current.Session("HoCode"), Request("BmcSlno"), "", False, False, False, "")
+      If dtResult.Rows.Count > 0 Then
         Dim flag As Integer = 0
 
         flag = DirectCast(Me.ViewState("Rights"), DataTable).Select("CMENU_UNIQUEID='ALLOW_TO_VIEW_HIDDEN_RESU'").Count
 
-        Dim flg1 As Integer = dtReuslt.Select("tsc_resulthide='Y'").Count
+        Dim flg1 As Integer = dtResult.Select("tsc_resulthide='Y'").Count
         If flg1 > 0 Then
           If flag = 0 Then
             genFun.RunScript(Me, "ShowError('Warning','Sorry You Have No Permission To View Hidden Results ');", True)
@@ -806,7 +806,7 @@ Partial Class LR_ResultEntryFormatedForm
         dtPrint.Columns.Add("PGCODE")
         dtPrint.Columns.Add("SMC_SLNO")
 
-        For Each row As DataRow In dtReuslt.Rows
+        For Each row As DataRow In dtResult.Rows
           Dim dr As DataRow
           dr = dtPrint.NewRow
           If Not row.Item("tsc_printed") = "B" Then
@@ -987,7 +987,7 @@ Partial Class LR_ResultEntryFormatedForm
     Dim imagepath As String = ""
     Dim imageuser As String = ""
     Dim imagePwd As String = ""
-    Dim mm As String = ""
+    Dim patientfile As String = ""
     Dim Fs As FileStream
     Dim Fn As New Dictionary(Of String, String)
     Dim billDate1 As Date
@@ -1026,17 +1026,17 @@ Partial Class LR_ResultEntryFormatedForm
         imagePwd = EMRDTO.FtpPassword
       End If
 
-      mm = ConfigurationManager.AppSettings("PatientFileFolder")
+      patientfile = ConfigurationManager.AppSettings("PatientFileFolder")
 
-      If IsNothing(mm) Then
-        mm = "/PatientDocs/"
-      ElseIf String.IsNullOrEmpty(mm) Then
-        mm = "/PatientDocs/"
+      If IsNothing(patientfile) Then
+        patientfile = "/PatientDocs/"
+      ElseIf String.IsNullOrEmpty(patientfile) Then
+        patientfile = "/PatientDocs/"
       Else
-        mm = "/" & mm & "/"
+        patientfile = "/" & patientfile & "/"
       End If
 
-      Dim PatientFolder As String = mm & ptno & "/" & "LabresultFormattedFormImages" & "/"
+      Dim PatientFolder As String = patientfile & ptno & "/" & "LabresultFormattedFormImages" & "/"
 
       imagepath = imagepath.TrimEnd("/")
 
@@ -1218,7 +1218,7 @@ Partial Class LR_ResultEntryFormatedForm
     Dim imagepath As String = ""
     Dim imageuser As String = ""
     Dim imagePwd As String = ""
-    Dim mm As String = ""
+    Dim patientfile As String = ""
     Try
       If Len(HttpContext.Current.Session("UserCode")) <= 0 OrElse Not IsPlainName(imageName) OrElse Not IsPlainName(ptno) Then
         Return "Failure"
@@ -1247,16 +1247,16 @@ Partial Class LR_ResultEntryFormatedForm
         imagePwd = EMRDTO.FtpPassword
       End If
 
-      mm = ConfigurationManager.AppSettings("PatientFileFolder")
+      patientfile = ConfigurationManager.AppSettings("PatientFileFolder")
 
-      If IsNothing(mm) Then
-        mm = "/PatientDocs/"
-      ElseIf String.IsNullOrEmpty(mm) Then
-        mm = "/PatientDocs/"
+      If IsNothing(patientfile) Then
+        patientfile = "/PatientDocs/"
+      ElseIf String.IsNullOrEmpty(patientfile) Then
+        patientfile = "/PatientDocs/"
       Else
-        mm = "/" & mm & "/"
+        patientfile = "/" & patientfile & "/"
       End If
-      Path = mm & ptno & "/" & "LabresultFormattedFormImages" & "/"
+      Path = patientfile & ptno & "/" & "LabresultFormattedFormImages" & "/"
       imagepath = imagepath.TrimEnd("/")
       fileName = imagepath & Path & imageName
 
