@@ -1,4 +1,4 @@
-''' <summary>The screen in headless Chromium: live editors and the client script's jobs.</summary>
+''' <summary>The screen in headless Chromium: live editors and the client script.</summary>
 Public Class BrowserTests
   Private Const EditorsReady As String = "['ckFormContent', 'txtImpression', 'txtFooterNote'].every(function (n) { return CKEDITOR.instances[n].status == 'ready'; })"
 
