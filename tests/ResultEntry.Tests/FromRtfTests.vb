@@ -1,5 +1,6 @@
 ''' <summary>The page's RTF to HTML call on a RichTextBox, which loads only under Mono: a short program is compiled
-''' with stubs/vbnc (Roslyn's vbc.exe) against src/bin/App.dll and run with xvfb-run.</summary>
+''' with stubs/vbnc (Roslyn's vbc.exe) against src/bin/App.dll and run with xvfb-run, its X server with -noreset:
+''' by default the server resets when Mono closes its first connection and may drop the next.</summary>
 Public Class FromRtfTests
   <Fact>
   Public Sub TurnsBoldItalicSpecialCharactersAndLinesIntoHtml()
@@ -14,7 +15,7 @@ Public Class FromRtfTests
       "    Console.Write(LR_ResultEntryFormatedForm.FromRtf(box))" & vbLf & "  End Sub" & vbLf & "End Module" & vbLf)
     Dim bin As String = IO.Path.Combine(repo, "src", "bin"), mono As String = "/usr/lib/mono/4.5/"
     Run(work, IO.Path.Combine(repo, "stubs", "vbnc"), $"-nologo -sdkpath:{mono} -r:{bin}/App.dll -r:{mono}System.Windows.Forms.dll -r:{mono}System.Web.dll -r:{mono}System.Drawing.dll -out:P.exe P.vb", bin)
-    Dim html As String = Run(work, "xvfb-run", "-a mono P.exe", bin)
+    Dim html As String = Run(work, "xvfb-run", "-a -s -noreset mono P.exe", bin)
     Assert.Contains("One&nbsp;<b>strong</b>&nbsp;&amp;&nbsp;<i>slanted</i><br />next&nbsp;row<br />", html)
   End Sub
 
